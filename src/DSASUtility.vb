@@ -688,6 +688,7 @@ Public Class DSASUtility
 
                 'Calculate Biased Rate Plus Uncertainty
                 sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shorelineDt, shoreIds, shorePts, biasFieldIndex, uncFldIndex, True)
+                m_rates.CalculateSums(sortList, studentT)
 
                 'Add Biased Rate and Uncertainty Plus values
                 valueBiasList.Add(System.Math.Round(m_rates.CalculateEPR(sortList), 2))

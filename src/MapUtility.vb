@@ -10,8 +10,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 ''' <summary>
 ''' Every lookup casts or reads CurrentMap, so it must be set before any other member is called.
 ''' </summary>
-<Guid("EDCA1B15-4BF1-4152-A80D-6BB07306FD64"), ClassInterface(ClassInterfaceType.None), _
-ComClass(MapUtility.ClassId, MapUtility.InterfaceId, MapUtility.EventsId)> _
+<ComClass(MapUtility.ClassId, MapUtility.InterfaceId, MapUtility.EventsId)> _
 Public Class MapUtility
   Private m_currentMap As IMap
   Private m_errorSwitch As System.Diagnostics.TraceSwitch = New System.Diagnostics.TraceSwitch("ErrorTrace", "Error Trace")

@@ -11,8 +11,7 @@ Imports ESRI.ArcGIS.Utility
 Imports ESRI.ArcGIS.Utility.BaseClasses
 Imports ESRI.ArcGIS.Utility.CATIDs
 
-<Guid("EE503236-A8E7-4DA0-83A2-28E7CB216596"), ClassInterface(ClassInterfaceType.None), _
-ComClass(NormalCast.ClassId, NormalCast.InterfaceId, NormalCast.EventsId)> _
+<ComClass(NormalCast.ClassId, NormalCast.InterfaceId, NormalCast.EventsId)> _
 Public NotInheritable Class NormalCast
   Inherits BaseCommand
 

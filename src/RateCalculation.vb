@@ -1217,9 +1217,8 @@ Public Class RateCalculation
     End Function
 
     ''' <summary>
-    ''' Converts the smallest and largest pair slopes to whole degrees, using floor and ceiling.
-    ''' Needs at least three entries: with two, the pair loop adds nothing and slopeArray(0)
-    ''' throws.
+    ''' Converts the smallest and largest slopes over every pair of entries to whole degrees,
+    ''' using floor and ceiling. Needs at least two entries.
     ''' </summary>
     Private Sub GetSlopeRange(ByVal inSortedList As SortedList, ByRef minSlope As Integer, ByRef maxSlope As Integer)
         Dim slopeVal As Double
@@ -1239,7 +1238,7 @@ Public Class RateCalculation
         Dim j As Integer
         Dim slopeArray As New ArrayList
 
-        For i = 1 To inSortedList.Count - 2
+        For i = 0 To inSortedList.Count - 2
             currDate = DecimalYear(CType(inSortedList.GetKey(i), Date))
             selDist = CDbl(inSortedList.GetByIndex(i))
 

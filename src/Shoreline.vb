@@ -185,7 +185,7 @@ Public Class RegistryUtility
             Return m_steps
         End Get
         Set(ByVal Value As Double)
-            m_dsasKey.SetValue("Transect Distance", Value)
+            m_dsasKey.SetValue("Spacing", Value)
         End Set
     End Property
 
@@ -194,7 +194,7 @@ Public Class RegistryUtility
             Return m_transLength
         End Get
         Set(ByVal Value As Double)
-            m_dsasKey.SetValue("Transect Length", Value)
+            m_dsasKey.SetValue("Length", Value)
 
         End Set
     End Property
@@ -204,7 +204,7 @@ Public Class RegistryUtility
             Return m_transLegLength
         End Get
         Set(ByVal Value As Double)
-            m_dsasKey.SetValue("Transect Leg Length", Value)
+            m_dsasKey.SetValue("Two Leg Length", Value)
         End Set
     End Property
 
@@ -213,7 +213,7 @@ Public Class RegistryUtility
             Return m_transDir
         End Get
         Set(ByVal Value As String)
-            m_dsasKey.SetValue("Transect Direction", Value)
+            m_dsasKey.SetValue("Direction", Value)
         End Set
     End Property
 
@@ -222,7 +222,7 @@ Public Class RegistryUtility
             Return m_transLayerColor
         End Get
         Set(ByVal Value As Integer)
-            m_dsasKey.SetValue("Transect Color", Value)
+            m_dsasKey.SetValue("Color", Value)
         End Set
     End Property
 
@@ -242,7 +242,7 @@ Public Class RegistryUtility
             Return m_baseLayer
         End Get
         Set(ByVal Value As String)
-            m_dsasKey.SetValue("Baseline Feature Layer", Value)
+            m_dsasKey.SetValue("Baseline", Value)
         End Set
     End Property
 
@@ -251,7 +251,7 @@ Public Class RegistryUtility
             Return m_shoreLayer
         End Get
         Set(ByVal Value As String)
-            m_dsasKey.SetValue("Shoreline Feature Layer", Value)
+            m_dsasKey.SetValue("Shoreline", Value)
         End Set
     End Property
 
