@@ -169,6 +169,8 @@ Namespace ESRI.ArcGIS.Carto
                 Return m_featureClass
             End Get
             Set(ByVal value As IFeatureClass)
+                ' Setting the class the layer already shows keeps its selection.
+                If value Is m_featureClass Then Return
                 m_featureClass = value
                 m_selection = New SelectionSet(CType(value, Table))
             End Set
