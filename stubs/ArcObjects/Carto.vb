@@ -77,10 +77,7 @@ End Namespace
 
 Namespace ESRI.ArcGIS.Carto
     Public Enum esriViewDrawPhase
-        esriViewNone = 0
-        esriViewBackground = 1
         esriViewGeography = 2
-        esriViewGeoSelection = 4
     End Enum
 
     Public Interface ILayer
@@ -111,7 +108,6 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface ILayerFields
-        ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(ByVal index As Integer) As IField
         Function FindField(ByVal fieldName As String) As Integer
     End Interface
@@ -136,7 +132,7 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IStandaloneTable
         Property Table As ITable
-        Property Name As String
+        ReadOnly Property Name As String
         ReadOnly Property Valid As Boolean
     End Interface
 
@@ -194,12 +190,6 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Public ReadOnly Property FieldCount As Integer Implements ILayerFields.FieldCount
-            Get
-                Return m_featureClass.Fields.FieldCount
-            End Get
-        End Property
-
         Public ReadOnly Property Field(ByVal index As Integer) As IField Implements ILayerFields.Field
             Get
                 Return m_featureClass.Fields.Field(index)
@@ -231,11 +221,10 @@ Namespace ESRI.ArcGIS.Carto
         Inherits FeatureLayer
     End Class
 
-    ''' <summary>A table shown in the map; its name is the table's unless one is given.</summary>
+    ''' <summary>A table shown in the map, under the table's name.</summary>
     Public Class StandaloneTable
         Implements IStandaloneTable
         Private m_table As ITable
-        Private m_name As String
 
         Public Property Table As ITable Implements IStandaloneTable.Table
             Get
@@ -243,17 +232,13 @@ Namespace ESRI.ArcGIS.Carto
             End Get
             Set(ByVal value As ITable)
                 m_table = value
-                m_name = Nothing
             End Set
         End Property
 
-        Public Property Name As String Implements IStandaloneTable.Name
+        Public ReadOnly Property Name As String Implements IStandaloneTable.Name
             Get
-                Return If(m_name, CType(m_table, IDataset).Name)
+                Return CType(m_table, IDataset).Name
             End Get
-            Set(ByVal value As String)
-                m_name = value
-            End Set
         End Property
 
         Public ReadOnly Property Valid As Boolean Implements IStandaloneTable.Valid

@@ -93,7 +93,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property OID As Integer
         ReadOnly Property Table As ITable
         Sub Store()
-        Sub Delete()
     End Interface
 
     Public Interface IFeatureBuffer
@@ -129,7 +128,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function CreateRowBuffer() As IRowBuffer
         Function Insert(ByVal useBuffering As Boolean) As ICursor
         Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As ICursor
-        Function RowCount(ByVal filter As IQueryFilter) As Integer
     End Interface
 
     Public Interface IFeatureClass
@@ -445,10 +443,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub Store() Implements IRow.Store
             m_table.Write(m_oid, m_values)
         End Sub
-
-        Public Sub Delete() Implements IRow.Delete
-            m_table.m_rows.Remove(m_oid)
-        End Sub
     End Class
 
     ''' <summary>
@@ -583,10 +577,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return New Cursor(Me, m_rows.Keys.ToList())
         End Function
 
-        Public Function RowCount(ByVal filter As IQueryFilter) As Integer Implements ITable.RowCount
-            Return m_rows.Count
-        End Function
-
         Friend Function NewRow() As Row
             Dim values(m_fields.FieldCount - 1) As Object
             For i As Integer = 0 To values.Length - 1
@@ -652,7 +642,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         Public Function FeatureCount(ByVal filter As IQueryFilter) As Integer Implements IFeatureClass.FeatureCount
-            Return RowCount(filter)
+            Return m_rows.Count
         End Function
 
         Public Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search

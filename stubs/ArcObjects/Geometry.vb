@@ -8,22 +8,15 @@ Namespace ESRI.ArcGIS.Geometry
         esriGeometryPoint = 1
         esriGeometryMultipoint = 2
         esriGeometryPolyline = 3
-        esriGeometryPolygon = 4
         esriGeometryLine = 13
     End Enum
 
     Public Enum esriSegmentExtension
         esriNoExtension = 0
-        esriExtendTangentAtFrom = 1
-        esriExtendTangentAtTo = 4
-        esriExtendTangents = 5
     End Enum
 
     Public Enum esriGeometryDimension
-        esriGeometryNoDimension = 0
         esriGeometry0Dimension = 1
-        esriGeometry1Dimension = 2
-        esriGeometry2Dimension = 4
     End Enum
 
 #Region "Spatial references"
