@@ -72,14 +72,7 @@ Public Class ChooseTransectLayer
             ' The layer's own confidence level names its fields; without one the setting applies.
             level = mapUtil.GetLCIName(transectLayer)
             If level = "" Then level = regutil.ConfidenceInterval
-            Select Case level
-                Case "90" : tArray = Globals.tArray90
-                Case "95" : tArray = Globals.tArray95
-                Case "98" : tArray = Globals.tArray98
-                Case "99" : tArray = Globals.tArray99
-                Case "99.8" : tArray = Globals.tArray99_8
-                Case "99.9" : tArray = Globals.tArray99_9
-            End Select
+            tArray = Globals.StudentT(level)
             transectFieldNames = dsasUtil.SetTransectFieldNames(level)
             intersectFieldNames = dsasUtil.SetFieldNames("Intersect", -1)
 

@@ -80,4 +80,26 @@ Public Module Globals
         3.433, 3.431, 3.429, 3.427, 3.425, 3.423, 3.421, 3.420, 3.418, 3.416, _
         3.415, 3.413, 3.412, 3.410, 3.409, 3.407, 3.406, 3.405, 3.403, 3.402, _
         3.401, 3.399, 3.398, 3.397, 3.396, 3.395, 3.394, 3.393, 3.392, 3.390}
+
+    ''' <summary>
+    ''' The t table of a confidence level. The level is matched as an exact string, so "95" selects
+    ''' a table but "95.0" does not, and gets Nothing.
+    ''' </summary>
+    Public Function StudentT(ByVal confidenceIntervalValue As String) As Double()
+        Select Case confidenceIntervalValue
+            Case "90"
+                Return tArray90
+            Case "95"
+                Return tArray95
+            Case "98"
+                Return tArray98
+            Case "99"
+                Return tArray99
+            Case "99.8"
+                Return tArray99_8
+            Case "99.9"
+                Return tArray99_9
+        End Select
+        Return Nothing
+    End Function
 End Module

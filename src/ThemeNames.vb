@@ -599,22 +599,7 @@ Partial Public Class ThemeNames
                         Exit Sub
                     End If
 
-                    ' The registry value is matched as an exact string, so "95" selects a table
-                    ' but "95.0" does not.
-                    Select Case confidenceIntervalValue
-                        Case "90"
-                            tArray = Globals.tArray90
-                        Case "95"
-                            tArray = Globals.tArray95
-                        Case "98"
-                            tArray = Globals.tArray98
-                        Case "99"
-                            tArray = Globals.tArray99
-                        Case "99.8"
-                            tArray = Globals.tArray99_8
-                        Case "99.9"
-                            tArray = Globals.tArray99_9
-                    End Select
+                    tArray = Globals.StudentT(confidenceIntervalValue)
 
 
                     ' This first transect is cast at distance 0, the start of the baseline, before
