@@ -130,7 +130,7 @@ Public Class ChooseTransectLayer
     ''' </summary>
     Private Function CreateTable(ByVal mapUtil As MapUtility, ByVal pGeodbases As Geodbases, ByVal tableName As String, _
     ByVal fieldNames As ArrayList, ByVal fieldProperties As ArrayList) As Boolean
-        If mapUtil.TableInMap(tableName) Then mapUtil.RemoveTableInMap(tableName)
+        mapUtil.RemoveTableInMap(tableName)
         If Not pGeodbases.CreateWorkspaceTable(tableName, fieldNames, fieldProperties, Nothing, "") Then Return False
         mapUtil.AddTableToToc(pGeodbases.GeodbTable)
         Return True
