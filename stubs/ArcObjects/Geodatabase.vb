@@ -517,20 +517,24 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend m_rows As New SortedDictionary(Of Integer, Object())
         Private m_nextOid As Integer = 1
 
+        ' The indexes of the OID and shape fields, or -1.
+        Private ReadOnly OidIndex As Integer
+        Friend ReadOnly ShapeIndex As Integer
+
         Friend Sub New(ByVal workspace As Workspace, ByVal name As String, ByVal fields As IFields)
             m_workspace = workspace
             m_name = name
             m_fields = fields
+            OidIndex = IndexOfType(esriFieldType.esriFieldTypeOID)
+            ShapeIndex = IndexOfType(esriFieldType.esriFieldTypeGeometry)
         End Sub
 
-        Friend ReadOnly Property ShapeIndex As Integer
-            Get
-                For i As Integer = 0 To m_fields.FieldCount - 1
-                    If m_fields.Field(i).Type = esriFieldType.esriFieldTypeGeometry Then Return i
-                Next
-                Return -1
-            End Get
-        End Property
+        Private Function IndexOfType(ByVal type As esriFieldType) As Integer
+            For i As Integer = 0 To m_fields.FieldCount - 1
+                If m_fields.Field(i).Type = type Then Return i
+            Next
+            Return -1
+        End Function
 
         Public ReadOnly Property Name As String Implements IDataset.Name
             Get
@@ -584,15 +588,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Next
             Return New Row(Me, -1, values)
         End Function
-
-        Private ReadOnly Property OidIndex As Integer
-            Get
-                For i As Integer = 0 To m_fields.FieldCount - 1
-                    If m_fields.Field(i).Type = esriFieldType.esriFieldTypeOID Then Return i
-                Next
-                Return -1
-            End Get
-        End Property
 
         ''' <summary>Stores a copy of the values under the OID, or under a new OID for -1.</summary>
         Friend Function Write(ByVal oid As Integer, ByVal values As Object()) As Integer
