@@ -132,10 +132,13 @@ Friend Module Jobs
         Return MakeLayer("Baseline", spatialReference, {"ID:SmallInteger", "Offshore:SmallInteger", "CastDir:SmallInteger"}, rows)
     End Function
 
-    ''' <summary>Straight shorelines from x = -100 to 1100 at the distances of the survey rows.</summary>
+    ''' <summary>
+    ''' Shorelines of survey rows: straight from x = -100 to 1100 at the row's distance, or the
+    ''' row's own polyline.
+    ''' </summary>
     Friend Function Shorelines(ByVal spatialReference As ISpatialReference, ByVal ParamArray rows()() As Object) As IFeatureLayer
         Return MakeLayer("Shorelines", spatialReference, {"Date_:String", "Accuracy:Double", "Bias:Double", "Uncertainty:Double"}, _
-            rows.Select(Function(s) New Object() {Poly(-100, s(1), 1100, s(1)), s(0), s(2), s(3), s(4)}).ToArray())
+            rows.Select(Function(s) New Object() {If(TypeOf s(1) Is IPolyline, s(1), Poly(-100, s(1), 1100, s(1))), s(0), s(2), s(3), s(4)}).ToArray())
     End Function
 
     ''' <summary>

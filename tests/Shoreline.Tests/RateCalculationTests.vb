@@ -4,10 +4,9 @@
 ''' </summary>
 Public Class RateCalculationTests
     Private Shared ReadOnly Transect As IPolyline = Poly(0, 0, 0, 300)
-    Friend Shared Function Shorelines(ByVal ParamArray specs()() As Object) As ArrayList
-        Dim rows = specs.Select(Function(s) New Object() {If(TypeOf s(1) Is IPolyline, s(1), Poly(-100, s(1), 100, s(1))), s(0), s(2), s(3), s(4)})
-        Dim layer As IFeatureLayer = MakeLayer("shorelines", Utm, {"Date_:String", "Accuracy:Double", "Bias:Double", "Uncertainty:Double"}, rows.ToArray())
-        Return New ArrayList(Fixtures.Rows(layer.FeatureClass))
+
+    Private Shared Function Shorelines(ByVal ParamArray specs()() As Object) As ArrayList
+        Return New ArrayList(Rows(Jobs.Shorelines(Utm, specs).FeatureClass))
     End Function
 
     Private Shared Function Rates(ByVal calc As RateCalculation, ByVal shoreList As ArrayList, Optional ByVal farthest As Boolean = False, _
