@@ -401,7 +401,7 @@ Public Class DSASUtility
             fldList.Add("BM_LR2")        'Field 31
             fldList.Add("BM_LSE")        'Field 32
             fldList.Add("BM_" + fldLCI)   'Field 33
-            fldList.Add("BPM_LMS")       'Field 34
+            fldList.Add("BM_LMS")        'Field 34
         End If
 
         Return fldList

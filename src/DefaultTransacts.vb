@@ -50,10 +50,10 @@ Public Class DefaultTransacts
             End If
         End If
 
-        ' radFurthest is only ever set, never cleared, so a false value leaves the screen's
-        ' previous radio choice in place.
         If FD = True Then
             miscFrm.radFurthest.Checked = True
+        Else
+            miscFrm.radClosest.Checked = True
         End If
 
         ' The stored colour is a Win32 integer, which FromWin32 reads in BGR byte order.
@@ -189,7 +189,7 @@ Public Class DefaultTransacts
                 .txtTwoLegLength.Double = regUtil.TransectLegLength
 
                 ' Any direction other than RIGHT, ignoring case, selects the second entry.
-                If regUtil.TransectDirection.ToUpper = "RIGHT" Then
+                If UCase(regUtil.TransectDirection) = "RIGHT" Then
                     .cmbCastDirection.SelectedIndex = 0
                 Else
                     .cmbCastDirection.SelectedIndex = 1

@@ -59,6 +59,7 @@ Imports System.ComponentModel
             Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\ESRI\\ArcGIS", True)
             If Not key Is Nothing Then
                 ArcMapInstallationDir = key.GetValue("InstallDir")
+                key.Close()
             Else
                 Throw New System.Configuration.Install.InstallException("Failed to find location of ArcMap.exe!")
             End If
@@ -78,12 +79,15 @@ Imports System.ComponentModel
                     ' The shipped copy is moved, not copied, so it no longer sits in the install
                     ' folder afterwards.
                     configFile.MoveTo(ArcMapInstallationDir & "\bin\ArcMap.exe.config")
+                    ' Uninstall deletes only a config that this install put there.
+                    stateSaver("ConfigMoved") = True
                 End If
             End If
         Catch excp As Exception
-            ' Every error ends here and is only shown in a message box; Install never throws, so
-            ' the setup run is not rolled back.
+            ' Every error ends here, is shown in a message box and is passed on, so the setup run
+            ' fails and is rolled back.
             MsgBox(excp.Message, MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "Error during installation")
+            Throw
         End Try
     End Sub
 
@@ -102,17 +106,19 @@ Imports System.ComponentModel
             Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\ESRI\\ArcGIS", True)
             If Not key Is Nothing Then
                 ArcMapInstallationDir = key.GetValue("InstallDir")
+                key.Close()
             Else
                 Throw New System.Configuration.Install.InstallException("Failed to find location of ArcMap.exe!")
             End If
 
             Dim configNew As New System.IO.FileInfo(ArcMapInstallationDir & "\bin\ArcMap.exe.config")
-            ' A missing config is not an error on uninstall.
-            If configNew.Exists Then
+            ' A missing config is not an error on uninstall, and one that was there before the
+            ' install is left in place.
+            If configNew.Exists And CBool(savedState("ConfigMoved")) Then
                 configNew.Delete()
             End If
         Catch excp As Exception
-            ' As in Install, errors are only shown and never passed on to the setup run.
+            ' Unlike Install, errors are only shown and never passed on to the setup run.
             MsgBox(excp.Message, MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "Error during unistallation")
         End Try
     End Sub

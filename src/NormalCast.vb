@@ -92,8 +92,8 @@ Public NotInheritable Class NormalCast
                 lyrName = fMap.Layer(i).Name
                 ' Case-insensitive, so a layer matching either configured name in any case is left
                 ' out.
-                If Not (lyrName.ToUpper = regutil.BaselineFeatureLayer.ToUpper) And _
-                  Not (lyrName.ToUpper = regutil.ShorelineFeatureLayer.ToUpper) Then
+                If Not (lyrName.ToUpper = UCase(regutil.BaselineFeatureLayer)) And _
+                  Not (lyrName.ToUpper = UCase(regutil.ShorelineFeatureLayer)) Then
                     castThms.cmbExistingLayer.Items.Add(lyrName)
                 End If
             Next

@@ -208,6 +208,9 @@ Public Class RateCalculation
             longDist = 0
             p_longcoord = Nothing
             p_coord = Nothing
+            ' A shoreline with no bias or accuracy value of its own takes none from the one before.
+            m_bias = 0.0R
+            transectAccuracy = 0
 
             shoreln = CType(shoreList(i), IFeature)
             blnadd = False

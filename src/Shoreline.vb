@@ -15,8 +15,8 @@ Imports ESRI.ArcGIS.DataSourcesGDB
 
 ''' <summary>
 ''' Keeps the transect settings for one user in a key under HKEY_CURRENT_USER. The fields only
-''' change through Read, ReadDefaults or the setters that assign them, so the getters return
-''' whatever was loaded last.
+''' change through Read, ReadDefaults or the setters, so the getters return whatever was
+''' loaded or set last.
 ''' </summary>
 Public Class RegistryUtility
     Private m_dsasReg As Microsoft.Win32.Registry
@@ -186,6 +186,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As Double)
             m_dsasKey.SetValue("Spacing", Value)
+            m_steps = Value
         End Set
     End Property
 
@@ -195,6 +196,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As Double)
             m_dsasKey.SetValue("Length", Value)
+            m_transLength = Value
 
         End Set
     End Property
@@ -205,6 +207,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As Double)
             m_dsasKey.SetValue("Two Leg Length", Value)
+            m_transLegLength = Value
         End Set
     End Property
 
@@ -214,6 +217,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As String)
             m_dsasKey.SetValue("Direction", Value)
+            m_transDir = Value
         End Set
     End Property
 
@@ -223,6 +227,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As Integer)
             m_dsasKey.SetValue("Color", Value)
+            m_transLayerColor = Value
         End Set
     End Property
 
@@ -243,6 +248,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As String)
             m_dsasKey.SetValue("Baseline", Value)
+            m_baseLayer = Value
         End Set
     End Property
 
@@ -252,6 +258,7 @@ Public Class RegistryUtility
         End Get
         Set(ByVal Value As String)
             m_dsasKey.SetValue("Shoreline", Value)
+            m_shoreLayer = Value
         End Set
     End Property
 
@@ -405,8 +412,8 @@ Public Class RecalculateTransects
 
                         ' The names are compared without regard to case. Layers with the same
                         ' name are each added, so the list can hold duplicates.
-                        If selLayer.ToUpper = regUtil.BaselineFeatureLayer.ToUpper Or _
-                        selLayer.ToUpper = regUtil.ShorelineFeatureLayer.ToUpper Then
+                        If selLayer.ToUpper = UCase(regUtil.BaselineFeatureLayer) Or _
+                        selLayer.ToUpper = UCase(regUtil.ShorelineFeatureLayer) Then
                         Else
                             newDialog.lstLayers.Items.Add(selLayer)
                         End If

@@ -98,6 +98,10 @@ Public Class CastTests
         cases.Add("name conflicts with input", Function() Cast(Host(), m_geodatabase, "BASELINE"))
         cases.Add("Baseline layer is either not projected", Function() Cast(Host(Baselines(geographic, New Object() {Poly(1000, 0, 0, 0), 1, 0, 1})), m_geodatabase))
         cases.Add("must be in the same coordinate system", Function() Cast(Host(shoreline:=Jobs.Shorelines(otherZone, Survey)), m_geodatabase))
+        cases.Add("Baseline layer  not found in map", Function()
+                                                                  ForgetSettings("Baseline", "Shoreline")
+                                                                  Return Cast(Host(), m_geodatabase)
+                                                              End Function)
         cases.Add("No Baselines with ID > 0", Function() Cast(Host(Baselines(Utm, New Object() {Poly(1000, 0, 0, 0), 0, 0, 1})), m_geodatabase))
         cases.Add("should be of type 'text'", Function()
                                                                  SaveSettings(dateField:="Accuracy")
@@ -144,5 +148,12 @@ Public Class RecalculateTests
         Next
         Assert.Equal({"Roads", "Shorelines", "Baseline"}, LayerNames(app))
         Assert.Equal(7.0, Value(Rows(roads.FeatureClass)(0), "EPR"))
+
+        ' With no baseline or shoreline saved yet, every layer is offered.
+        ForgetSettings("Baseline", "Shoreline")
+        Assert.Empty(Answering(Sub()
+                                   command.OnClick()
+                                   Assert.Equal({"Roads", "Shorelines", "Baseline"}, Find(Of ListBox)(OpenForm(Of ChooseTransectLayer)(), "lstLayers").Items.Cast(Of String).ToArray())
+                               End Sub))
     End Sub
 End Class

@@ -158,6 +158,15 @@ Friend Module Jobs
         Shoreline.Globals.regutil.Write(spacing, 300, 40, direction, "255", 1, "Baseline", "Shorelines", dateField, "Accuracy", 4, False, farthest, "95", onOff)
     End Sub
 
+    ''' <summary>Takes the named values out of the saved settings, as on a first run.</summary>
+    Friend Sub ForgetSettings(ByVal ParamArray names() As String)
+        ' Not closed: under Mono, closing a second handle to the key closes the settings' own.
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Shoreline", True)
+        For Each name As String In names
+            key.DeleteValue(name, False)
+        Next
+    End Sub
+
     ''' <summary>The named control of a form, wherever it sits.</summary>
     Friend Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
         Return CType(form.Controls.Find(name, True)(0), T)

@@ -35,6 +35,10 @@ Public Class JobTests
     <Fact>
     Public Sub DefaultParametersSavesBothFormsAndRestoresTheDefaults()
         Dim first As DefaultTransacts = DefaultParameters()
+        ' Before any Make Default there is no default direction, and the second entry is chosen.
+        ForgetSettings("Default Direction")
+        Find(Of Button)(first, "btnRestore").PerformClick()
+        Assert.Equal(1, Find(Of ComboBox)(Shoreline.Globals.miscFrm, "cmbCastDirection").SelectedIndex)
         Find(Of ComboBox)(first, "cmbBaselineFC").SelectedItem = "Baseline"
         Find(Of ComboBox)(first, "cmbShorelineFC").SelectedItem = "Shorelines"
         Find(Of ComboBox)(first, "cmbDateField").SelectedItem = "Date_"
@@ -145,5 +149,9 @@ Public Class JobTests
         Dim switches = XDocument.Load(config).Descendants("switches").Elements("add").ToDictionary(Function(e) e.@name, Function(e) e.@value)
         Assert.Equal("1", switches("ErrorTrace"))
         Assert.Equal("3", switches("InfoTrace"))
+        ' A step that fails, here the registration for COM that Mono lacks, fails the setup run.
+        Dim failure As Exception = Nothing
+        Assert.Single(Answering(Sub() failure = Record.Exception(Sub() Call New InstallationConfig().Install(New Hashtable))))
+        Assert.NotNull(failure)
     End Sub
 End Class

@@ -58,6 +58,10 @@ Public Class RateCalculationTests
         Assert.Equal(3.5, sceAccuracy, 6)
         Assert.Equal(-50.0, calc.CalculateNSM(list, nsmAccuracy), 6)
         Assert.Equal(3.5, nsmAccuracy, 6)
+        ' A shoreline without an accuracy takes the default of 10, not the one before it.
+        list = Rates(calc, Shorelines(Survey(0), Survey(1), New Object() {"1/1/2010", 50.0, DBNull.Value, 0.0, 0.0}))
+        calc.CalculateNSM(list, nsmAccuracy)
+        Assert.Equal(5.0, nsmAccuracy, 6)
     End Sub
 
     <Fact>
@@ -132,6 +136,9 @@ Public Class RateCalculationTests
         Assert.Equal(New Double() {100, 81, 52}, Rates(calc, shoreList, bias:=4).Values.Cast(Of Double).ToArray())
         Assert.Equal(New Double() {100, 81.5, 53}, Rates(calc, shoreList, bias:=4, unc:=5).Values.Cast(Of Double).ToArray())
         Assert.Equal(New Double() {100, 80.5, 51}, Rates(calc, shoreList, bias:=4, unc:=5, neg:=True).Values.Cast(Of Double).ToArray())
+        ' A shoreline without a bias takes none from the one before it.
+        Dim noBias As ArrayList = Shorelines(Survey(0), Survey(1), New Object() {"1/1/2010", 50.0, 1.5, DBNull.Value, DBNull.Value})
+        Assert.Equal(New Double() {100, 81, 50}, Rates(calc, noBias, bias:=4).Values.Cast(Of Double).ToArray())
         calc.Offshore = True
         Assert.Equal(New Double() {100, 79, 48}, Rates(calc, shoreList, bias:=4).Values.Cast(Of Double).ToArray())
     End Sub

@@ -131,8 +131,11 @@ Public Class UtilityTests
         settings.TransectLayerColor = 65280
         settings.BaselineFeatureLayer = "b3"
         settings.ShorelineFeatureLayer = "s3"
+        Dim setValues As Func(Of Object()) = Function() New Object() {settings.Steps, settings.TransectLength, settings.TransectLegLength, _
+            settings.TransectDirection, settings.TransectLayerColor, settings.BaselineFeatureLayer, settings.ShorelineFeatureLayer}
+        ' Seen at once, and saved for the next Read.
+        Assert.Equal(New Object() {75.0, 500.0, 30.0, "Right", 65280, "b3", "s3"}, setValues())
         settings.Read()
-        Assert.Equal(New Object() {75.0, 500.0, 30.0, "Right", 65280, "b3", "s3"}, New Object() {settings.Steps, settings.TransectLength, _
-            settings.TransectLegLength, settings.TransectDirection, settings.TransectLayerColor, settings.BaselineFeatureLayer, settings.ShorelineFeatureLayer})
+        Assert.Equal(New Object() {75.0, 500.0, 30.0, "Right", 65280, "b3", "s3"}, setValues())
     End Sub
 End Class
