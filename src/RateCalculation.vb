@@ -200,8 +200,8 @@ Public Class RateCalculation
         Dim shoreln As IFeature
         Dim p_longcoord As IPoint
         Dim j As Integer
-        Dim m_bias As Double = 0.0R
-        Dim m_unc As Double = 0.0R
+        Dim bias As Double = 0.0R
+        Dim uncertainty As Double = 0.0R
         For i = 0 To shoreList.Count - 1
             inShoreline = False
             dist = 0
@@ -209,7 +209,7 @@ Public Class RateCalculation
             p_longcoord = Nothing
             p_coord = Nothing
             ' A shoreline with no bias or accuracy value of its own takes none from the one before.
-            m_bias = 0.0R
+            bias = 0.0R
             transectAccuracy = 0
 
             shoreln = CType(shoreList(i), IFeature)
@@ -226,18 +226,18 @@ Public Class RateCalculation
                 ' offshore gives -1.5.
                 If biasFieldIndex <> -1 Then
                     If IsNumeric(shoreln.Value(biasFieldIndex)) = True Then
-                        m_bias = CDbl(shoreln.Value(biasFieldIndex))
+                        bias = CDbl(shoreln.Value(biasFieldIndex))
                         If uncFieldIndex <> -1 Then
                             If IsNumeric(shoreln.Value(uncFieldIndex)) = True Then
-                                m_unc = CDbl(shoreln.Value(uncFieldIndex))
+                                uncertainty = CDbl(shoreln.Value(uncFieldIndex))
                                 If blnNeg = True Then
-                                    m_unc = m_unc * -1
+                                    uncertainty = uncertainty * -1
                                 End If
-                                m_bias = m_bias + m_unc
+                                bias = bias + uncertainty
                             End If
                         End If
                         If m_offshore = True Then
-                            m_bias = m_bias * (-1)
+                            bias = bias * (-1)
                         End If
                     End If
                 End If
@@ -247,8 +247,8 @@ Public Class RateCalculation
                 intersectionDate = CType(shoreln.Value(dateFieldIndex), Date)
                 If biasFieldIndex <> -1 Then
                     If m_infoSwitch.TraceInfo Then
-                        writeLine(String.Concat(CStr(intersectionDate), " Offset : ", CStr(m_bias)))
-                        writeLine(String.Concat(CStr(intersectionDate), " Uncertainty : ", CStr(m_unc)))
+                        writeLine(String.Concat(CStr(intersectionDate), " Offset : ", CStr(bias)))
+                        writeLine(String.Concat(CStr(intersectionDate), " Uncertainty : ", CStr(uncertainty)))
                     End If
                 End If
 
@@ -268,7 +268,7 @@ Public Class RateCalculation
                                 End If
                             Next
 
-                            dist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, p_coord) + m_bias
+                            dist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, p_coord) + bias
                             ' The comparisons are strict, so an equal distance keeps the
                             ' shoreline already chosen.
                             If farthest = True Then
@@ -301,7 +301,7 @@ Public Class RateCalculation
                 ' same-date shoreline never adds to pointCount or to the accuracy table.
                 If inShoreline = False Then
                     blnadd = True
-                    dist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, p_coord) + m_bias
+                    dist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, p_coord) + bias
                     returnSortedList.Add(intersectionDate, dist)
                     m_shoreids.Add(shoreln.Value(dateFieldIndex))
                     m_distance.Add(dist)
@@ -313,9 +313,9 @@ Public Class RateCalculation
 
                 If biasFieldIndex <> -1 Then
                     If IsNumeric(shoreln.Value(biasFieldIndex)) = True Then
-                        m_bias = CDbl(shoreln.Value(biasFieldIndex))
+                        bias = CDbl(shoreln.Value(biasFieldIndex))
                         If m_offshore = True Then
-                            m_bias = m_bias * (-1)
+                            bias = bias * (-1)
                         End If
                     End If
                 End If
@@ -326,7 +326,7 @@ Public Class RateCalculation
                     If farthest = True Then
                         blnadd = True
                         intersectPoint = pointCollection.Geometry(k)
-                        longDist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, intersectPoint) + m_bias
+                        longDist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, intersectPoint) + bias
 
                         If (p_longcoord Is Nothing) Or (longDist > dist) Then
                             p_longcoord = intersectPoint
@@ -335,7 +335,7 @@ Public Class RateCalculation
                     Else
                         blnadd = True
                         intersectPoint = pointCollection.Geometry(k)
-                        longDist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, intersectPoint) + m_bias
+                        longDist = GetDistanceBetweenTwoPoints(transPoly.FromPoint, intersectPoint) + bias
 
                         If (p_longcoord Is Nothing) Or (longDist < dist) Then
                             p_longcoord = intersectPoint
@@ -453,8 +453,6 @@ Public Class RateCalculation
     ''' gives 5.
     ''' </summary>
     Private Function GetDistanceBetweenTwoPoints(ByVal startPoint As IPoint, ByVal endPoint As IPoint) As Double
-        Dim p_line As ILine = New LineClass
-        p_line.PutCoords(startPoint, endPoint)
         Dim delX As Double = endPoint.X - startPoint.X
         Dim delY As Double = endPoint.Y - startPoint.Y
         Return Math.Sqrt(delX * delX + delY * delY)
@@ -559,55 +557,55 @@ Public Class RateCalculation
         ' x and distance y. Weights are read by position, so CalculateRates must have just run
         ' for the same list. With fewer than three samples it returns without touching the
         ' stored sums, and every reader checks the same count.
-        Dim pr_count As Double
+        Dim sumW As Double
         Dim p_enum As IDictionaryEnumerator
         Dim dateVal As Double
         Dim distance As Double
 
-        pr_count = 0 ' sigma w
+        sumW = 0 ' sigma w
 
-        Dim pwr_count As Double
-        Dim pwdt_count As Double
-        Dim pwr2_count As Double
-        Dim pwr_dt_count As Double
-        Dim pwdt2_count As Double
+        Dim sumWX As Double
+        Dim sumWY As Double
+        Dim sumWXY As Double
+        Dim sumWXX As Double
+        Dim sumWYY As Double
 
-        Dim prxJ As Double
-        Dim pdtxJ As Double
+        Dim wMeanX As Double
+        Dim wMeanY As Double
 
-        Dim psxJ As Double
-        Dim psdtxJ As Double
+        Dim sumX As Double
+        Dim sumY As Double
 
-        Dim pdtJ As Double
+        Dim sumYY As Double
 
-        Dim psx2J As Double
+        Dim sumXX As Double
 
-        Dim psxy_ordinaryJ As Double
+        Dim sumXY As Double
 
         Dim inverseSquare As ArrayList
 
-        Dim pw_i As Double
-        Dim psx_i As Double
+        Dim meanX As Double
+        Dim meanY As Double
 
-        pwr_count = 0
-        pwdt_count = 0
-        pwr2_count = 0
-        pwr_dt_count = 0
-        pwdt2_count = 0
+        sumWX = 0
+        sumWY = 0
+        sumWXY = 0
+        sumWXX = 0
+        sumWYY = 0
 
-        prxJ = 0 'weighted mean x
-        pdtxJ = 0 'weighted mean y
+        wMeanX = 0 'weighted mean x
+        wMeanY = 0 'weighted mean y
 
-        psxJ = 0 ' ordinary sigmax
-        psdtxJ = 0 ' ordinary sigmay
+        sumX = 0 ' ordinary sigmax
+        sumY = 0 ' ordinary sigmay
 
-        pdtJ = 0
+        sumYY = 0
 
-        psx2J = 0
-        psxy_ordinaryJ = 0
+        sumXX = 0
+        sumXY = 0
 
-        pw_i = 0
-        psx_i = 0
+        meanX = 0
+        meanY = 0
         'Calculate the inverse suare from the accuracy table
         inverseSquare = InverseSquareOfAccuracy(m_accuracy)
 
@@ -632,27 +630,27 @@ Public Class RateCalculation
             i_enum.MoveNext()
             distance = CType(p_enum.Value, [Double])
             dateVal = DecimalYear(CType(p_enum.Key, Date))
-            ' Calculate the weighted sums pr becomes sigma w(i)*x(i)
-            pr_count = pr_count + CDbl(i_enum.Current)
-            psxJ = psxJ + dateVal
+            ' Calculate the weighted sums, such as sumWX = sigma w(i)*x(i)
+            sumW = sumW + CDbl(i_enum.Current)
+            sumX = sumX + dateVal
 
 
-            psdtxJ = psdtxJ + distance
+            sumY = sumY + distance
 
 
-            pwr_count = pwr_count + CDbl(i_enum.Current) * dateVal
+            sumWX = sumWX + CDbl(i_enum.Current) * dateVal
 
 
-            pwdt_count = pwdt_count + CDbl(i_enum.Current) * distance
+            sumWY = sumWY + CDbl(i_enum.Current) * distance
 
 
-            pwr_dt_count = pwr_dt_count + CDbl(i_enum.Current) * dateVal * dateVal
-            pwdt2_count = pwdt2_count + CDbl(i_enum.Current) * distance * distance
-            pwr2_count = pwr2_count + CDbl(i_enum.Current) * dateVal * distance
+            sumWXX = sumWXX + CDbl(i_enum.Current) * dateVal * dateVal
+            sumWYY = sumWYY + CDbl(i_enum.Current) * distance * distance
+            sumWXY = sumWXY + CDbl(i_enum.Current) * dateVal * distance
 
-            psx2J = psx2J + dateVal * dateVal
-            pdtJ = pdtJ + distance * distance
-            psxy_ordinaryJ = psxy_ordinaryJ + dateVal * distance
+            sumXX = sumXX + dateVal * dateVal
+            sumYY = sumYY + distance * distance
+            sumXY = sumXY + dateVal * distance
 
             If (m_infoSwitch.TraceInfo) Then
                 Trace.WriteLine(vbTab & "Inverse Square : " & CStr(dateVal) & "," & CType(i_enum.Current, String))
@@ -661,43 +659,43 @@ Public Class RateCalculation
 
         ' Sxx = sum(w*x^2) - W*mean^2, where mean = sum(w*x)/W; yy and xy follow the same
         ' pattern. Zero accuracies were replaced earlier, so W is positive.
-        prxJ = pwr_count / pr_count
-        pdtxJ = pwdt_count / pr_count
-        m_sumsqXX = pwr_dt_count - prxJ * prxJ * pr_count
-        m_sumsqYY = pwdt2_count - pdtxJ * pdtxJ * pr_count
-        m_sumsqXY = pwr2_count - pr_count * prxJ * pdtxJ
+        wMeanX = sumWX / sumW
+        wMeanY = sumWY / sumW
+        m_sumsqXX = sumWXX - wMeanX * wMeanX * sumW
+        m_sumsqYY = sumWYY - wMeanY * wMeanY * sumW
+        m_sumsqXY = sumWXY - sumW * wMeanX * wMeanY
 
         ' Ordinary form: sum(x^2) - n*mean^2. Example: x of 2000, 2005 and 2010 gives a mean
         ' of 2005 and Sxx = 50.
-        pw_i = psxJ / m_wSampleCount
-        psx_i = psdtxJ / m_wSampleCount
-        m_sumsqXXordinary = psx2J - pw_i * pw_i * m_wSampleCount
-        m_sumsqYYordinary = pdtJ - psx_i * psx_i * m_wSampleCount
-        m_sumsqXYordinary = psxy_ordinaryJ - pw_i * psx_i * m_wSampleCount
+        meanX = sumX / m_wSampleCount
+        meanY = sumY / m_wSampleCount
+        m_sumsqXXordinary = sumXX - meanX * meanX * m_wSampleCount
+        m_sumsqYYordinary = sumYY - meanY * meanY * m_wSampleCount
+        m_sumsqXYordinary = sumXY - meanX * meanY * m_wSampleCount
 
         If (m_infoSwitch.TraceInfo) Then
 
             writeLine("Weighted Sums::")
-            Trace.WriteLine(vbTab & "SumW        : " & CStr(pr_count))
-            Trace.WriteLine(vbTab & "SumX" & vbTab & vbTab & ": " & CStr(psxJ))
-            Trace.WriteLine(vbTab & "SumY" & vbTab & vbTab & ": " & CStr(psdtxJ))
-            Trace.WriteLine(vbTab & "SumWX" & vbTab & vbTab & ": " & CStr(pwr_count))
-            Trace.WriteLine(vbTab & "SumWY" & vbTab & vbTab & ": " & CStr(pwdt_count))
-            Trace.WriteLine(vbTab & "SumWXX" & vbTab & "    : " & CStr(pwr_dt_count))
-            Trace.WriteLine(vbTab & "SumWYY" & vbTab & "    : " & CStr(pwdt2_count))
-            Trace.WriteLine(vbTab & "SumWXY" & vbTab & "    : " & CStr(pwr2_count))
-            Trace.WriteLine(vbTab & "WMeanX" & vbTab & vbTab & ": " & CStr(prxJ))
-            Trace.WriteLine(vbTab & "WMeanY" & vbTab & vbTab & ": " & CStr(pdtxJ))
+            Trace.WriteLine(vbTab & "SumW        : " & CStr(sumW))
+            Trace.WriteLine(vbTab & "SumX" & vbTab & vbTab & ": " & CStr(sumX))
+            Trace.WriteLine(vbTab & "SumY" & vbTab & vbTab & ": " & CStr(sumY))
+            Trace.WriteLine(vbTab & "SumWX" & vbTab & vbTab & ": " & CStr(sumWX))
+            Trace.WriteLine(vbTab & "SumWY" & vbTab & vbTab & ": " & CStr(sumWY))
+            Trace.WriteLine(vbTab & "SumWXX" & vbTab & "    : " & CStr(sumWXX))
+            Trace.WriteLine(vbTab & "SumWYY" & vbTab & "    : " & CStr(sumWYY))
+            Trace.WriteLine(vbTab & "SumWXY" & vbTab & "    : " & CStr(sumWXY))
+            Trace.WriteLine(vbTab & "WMeanX" & vbTab & vbTab & ": " & CStr(wMeanX))
+            Trace.WriteLine(vbTab & "WMeanY" & vbTab & vbTab & ": " & CStr(wMeanY))
             Trace.WriteLine(vbTab & "SumsqWXX" & vbTab & ": " & CStr(m_sumsqXX))
             Trace.WriteLine(vbTab & "SumsqWYY" & vbTab & ": " & CStr(m_sumsqYY))
             Trace.WriteLine(vbTab & "SumsqWXY" & vbTab & ": " & CStr(m_sumsqXY))
 
             writeLine("Ordinary Sums::")
-            Trace.WriteLine(vbTab & "MeanX" & vbTab & vbTab & ": " & CStr(pw_i))
-            Trace.WriteLine(vbTab & "MeanY" & vbTab & vbTab & ": " & CStr(psx_i))
-            Trace.WriteLine(vbTab & "SigmaXX" & vbTab & ": " & CStr(psx2J))
-            Trace.WriteLine(vbTab & "SigmaYY" & vbTab & ": " & CStr(pdtJ))
-            Trace.WriteLine(vbTab & "SigmaXY" & vbTab & ": " & CStr(psxy_ordinaryJ))
+            Trace.WriteLine(vbTab & "MeanX" & vbTab & vbTab & ": " & CStr(meanX))
+            Trace.WriteLine(vbTab & "MeanY" & vbTab & vbTab & ": " & CStr(meanY))
+            Trace.WriteLine(vbTab & "SigmaXX" & vbTab & ": " & CStr(sumXX))
+            Trace.WriteLine(vbTab & "SigmaYY" & vbTab & ": " & CStr(sumYY))
+            Trace.WriteLine(vbTab & "SigmaXY" & vbTab & ": " & CStr(sumXY))
             Trace.WriteLine(vbTab & "SumsqXX" & vbTab & ": " & CStr(m_sumsqXXordinary))
             Trace.WriteLine(vbTab & "SumsqYY" & vbTab & ": " & CStr(m_sumsqYYordinary))
             Trace.WriteLine(vbTab & "SumsqXY" & vbTab & ": " & CStr(m_sumsqXYordinary))
@@ -1277,7 +1275,7 @@ Public Class RateCalculation
     ''' Mode(z), and the error is the median squared deviation from it. Returns the slope,
     ''' intercept and error of the smallest error; ties keep the lower angle.
     ''' </summary>
-    Private Sub RegressLMSSub(ByVal inSList As SortedList, ByVal a0 As Double, ByVal a1 As Double, ByVal n_angles As Integer, ByRef outSlope As Double, ByRef outICept As Double, ByRef outOffset As Double)
+    Private Sub RegressLMSSub(ByVal inSList As SortedList, ByVal a0 As Double, ByVal a1 As Double, ByVal n_angles As Integer, ByRef outSlope As Double, ByRef outICept As Double, ByRef outError As Double)
         Dim d_angle As Double
         Dim i_angle As Integer
         Dim angle As Double
@@ -1349,7 +1347,7 @@ Public Class RateCalculation
         End If
         outSlope = CDbl(slopes(i_mode))
         outICept = CDbl(z_hist(i_mode))
-        outOffset = CDbl(e_hist(i_mode))
+        outError = CDbl(e_hist(i_mode))
         If (m_infoSwitch.TraceInfo And blnExtendedlog) Then
             writeLine("stat(1):" + CStr(outSlope))
         End If
@@ -1357,7 +1355,7 @@ Public Class RateCalculation
             writeLine("stat(2):" + CStr(outICept))
         End If
         If (m_infoSwitch.TraceInfo And blnExtendedlog) Then
-            writeLine("stat(3):" + CStr(outOffset))
+            writeLine("stat(3):" + CStr(outError))
         End If
 
     End Sub

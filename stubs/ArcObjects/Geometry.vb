@@ -364,10 +364,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Sub
     End Class
 
-    Public Class LineClass
-        Inherits Line
-    End Class
-
     Public Class Polyline
         Inherits CurveBase
         Implements IPolyline, ISegmentCollection, ITopologicalOperator
