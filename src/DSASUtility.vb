@@ -553,8 +553,8 @@ Public Class DSASUtility
     ByVal biasFieldIndex As Integer, ByVal uncFldIndex As Integer, _
     ByRef valueBiasList As ArrayList, ByRef valueDistList As ArrayList, ByRef valueBiasDistList As ArrayList, ByVal extendedLog As Boolean)
 
-        Dim shorelineDt As String
         Dim shoreIds As String
+        Dim shorelineDt As String
         Dim shorePts As Integer
         Dim sortList As SortedList
         Dim transparams As New ArrayList
@@ -576,15 +576,15 @@ Public Class DSASUtility
         transparams.Add(CalculateAzimuth(inPolyline))
 
         'Calculate Original Rates
-        sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shorelineDt, shoreIds, shorePts, -1, -1, False)
+        sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shoreIds, shorelineDt, shorePts, -1, -1, False)
         ' CalculateSums must run after each CalculateRates and before the weighted and linear
         ' calls below. Those calls take no list and read the sums held in m_rates.
         m_rates.CalculateSums(sortList, studentT)
 
-        ' shoreIds and shorePts are ByRef outputs of CalculateRates, and the bias and uncertainty
+        ' shorelineDt and shorePts are ByRef outputs of CalculateRates, and the bias and uncertainty
         ' passes below overwrite them. The original pass's values must therefore be captured here,
         ' before those passes run.
-        transparams.Add(shoreIds) ' Field 12
+        transparams.Add(shorelineDt) ' Field 12
         transparams.Add(shorePts) ' Field 13
         transparams.Add(System.Math.Round(m_rates.CalculateEPR(sortList), 2)) ' Field 14
         transparams.Add(System.Math.Round(m_rates.CalculateJKR(sortList), 2)) ' Field 15
@@ -642,7 +642,7 @@ Public Class DSASUtility
             If m_infoSwitch.TraceInfo Then writeLine("Bias Calculation")
 
             'Calculate Biased Rates
-            sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shorelineDt, shoreIds, shorePts, biasFieldIndex, -1, False)
+            sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shoreIds, shorelineDt, shorePts, biasFieldIndex, -1, False)
             m_rates.CalculateSums(sortList, studentT)
 
             'Add Biased Rates
@@ -667,7 +667,7 @@ Public Class DSASUtility
                 ' -1 in either means not requested.
                 If m_infoSwitch.TraceInfo Then writeLine("Uncertainty Calculation")
                 'Calculate Biased Rate Minus Uncertainty
-                sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shorelineDt, shoreIds, shorePts, biasFieldIndex, uncFldIndex, False)
+                sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shoreIds, shorelineDt, shorePts, biasFieldIndex, uncFldIndex, False)
                 m_rates.CalculateSums(sortList, studentT)
 
                 'Add Biased Rate and Uncertainty Minus values
@@ -687,7 +687,7 @@ Public Class DSASUtility
                 valueBiasDistList.Add(m_rates.Distance)
 
                 'Calculate Biased Rate Plus Uncertainty
-                sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shorelineDt, shoreIds, shorePts, biasFieldIndex, uncFldIndex, True)
+                sortList = m_rates.CalculateRates(shoreAList, inPolyline, dateFieldIndex, acuracyFieldIndex, acuracy, isFurthest, transDir, shoreIds, shorelineDt, shorePts, biasFieldIndex, uncFldIndex, True)
                 m_rates.CalculateSums(sortList, studentT)
 
                 'Add Biased Rate and Uncertainty Plus values
@@ -718,7 +718,6 @@ Public Class DSASUtility
     End Function
 
     Private Function CalculateAzimuth(ByVal inPolyline As IPolyline) As Double
-        Dim pi As Double = 4 * Math.Atan(1)
         Dim pCurve As ICurve
         Dim startPt As IPoint
         Dim endPt As IPoint
@@ -737,7 +736,7 @@ Public Class DSASUtility
         ' Converts radians to degrees, then shifts by a half turn. For example, 1.5708 rad gives
         ' 90, minus 180 is -90, and the wrap below makes it 270. For a raw azimuth from 0 up to
         ' 360, the result stays from 0 up to 360.
-        pAzimuth = pVector.Azimuth * 360 / (2 * pi) - 180
+        pAzimuth = pVector.Azimuth * 360 / (2 * Math.PI) - 180
         If pAzimuth < 0 Then pAzimuth = pAzimuth + 360
 
         Return pAzimuth
