@@ -37,7 +37,7 @@ Public Class ChooseTransectLayer
         Dim intersectFieldNames As ArrayList
         Dim listOfFeatures As New ArrayList
         Dim hashTransectAnchor As New Hashtable
-        Dim listOfBiasFields As New ArrayList
+        Dim listOfBiasValues As New ArrayList
         Dim listOfDistances As New ArrayList
         Dim listOfBiasDistances As New ArrayList
         Dim featCurs As IFeatureCursor
@@ -104,11 +104,11 @@ Public Class ChooseTransectLayer
                 dsasUtil.SetTransectFieldValues(shorelines, pFeat.Shape, hashTransectAnchor, NullToZero(pFeat.Value(autogenField)), tArray, _
                                                 NullToZero(pFeat.Value(baselineIdField)), dateField, accuracyField, regutil.DefaultAccuracy, _
                                                 regutil.FurthestDistance, regutil.TransectDirection, NullToZero(pFeat.Value(transOrderField)), _
-                                                biasField, uncertaintyField, listOfBiasFields, listOfDistances, listOfBiasDistances, False)
-                pGeodbases.InsertFeature(pFeat, transectFieldNames, intersectFieldNames, hashTransectAnchor, listOfBiasFields, _
+                                                biasField, uncertaintyField, listOfBiasValues, listOfDistances, listOfBiasDistances, False)
+                pGeodbases.InsertFeature(pFeat, transectFieldNames, intersectFieldNames, hashTransectAnchor, listOfBiasValues, _
                                          biasField, uncertaintyField, listOfDistances, listOfBiasDistances)
                 hashTransectAnchor.Clear()
-                listOfBiasFields.Clear()
+                listOfBiasValues.Clear()
                 listOfDistances.Clear()
                 listOfBiasDistances.Clear()
             Next

@@ -159,7 +159,7 @@ Public Class RegistryUtility
     ''' Writes the loaded fields only when the InfoTrace switch is set to Info or higher. With
     ''' no switch configured it stays Off and nothing is written.
     ''' </summary>
-    Public Sub TraceRegistrayValues()
+    Public Sub TraceRegistryValues()
         If m_infoSwitch.TraceInfo Then
             writeLine("Transect parameters are::")
             Trace.WriteLine(m_baseLayer, vbTab & "Baseline feature layer: ")

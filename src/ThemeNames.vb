@@ -44,22 +44,22 @@ Partial Public Class ThemeNames
         Dim listOfFields As System.Collections.ArrayList
         Dim intersectTable As ESRI.ArcGIS.Geodatabase.ITable
         ' This is the Bias field index. -1 means no Bias field.
-        Dim iFieldCount As Integer = -1
+        Dim biasField As Integer = -1
         Dim biasList As System.Collections.ArrayList
         Dim biasTable As ESRI.ArcGIS.Geodatabase.ITable
         Dim distTable As ESRI.ArcGIS.Geodatabase.ITable
         Dim distList As System.Collections.ArrayList
         Dim eDsasUtil As DSASUtility
-        Dim sortShorelinesByDate As System.Collections.ArrayList 'sorted list of shorelines by year
+        Dim shorelinesByDate As System.Collections.ArrayList 'sorted list of shorelines by year
 
         Dim pShorelineFeatureLayer As ESRI.ArcGIS.Carto.IFeatureLayer
         Dim pGeodbases As Geodbases
         Dim intersectFldList As System.Collections.ArrayList
-        Dim zTable As ESRI.ArcGIS.Geodatabase.ITable
+        Dim biasDistTable As ESRI.ArcGIS.Geodatabase.ITable
         Dim pPolylineSegment As ESRI.ArcGIS.Geometry.IPolyline
         Dim pPolylineFeatureLayer As ESRI.ArcGIS.Carto.IFeatureLayer
         Dim numberOfBaselineFeatures As Integer
-        Dim listOfTransectFeatures As System.Collections.ArrayList
+        Dim listOfFieldProperties As System.Collections.ArrayList
 
         ' This is the Uncertainty field index. -1 means the field is absent.
         Dim biasUncertaintyField As Integer = -1
@@ -71,11 +71,11 @@ Partial Public Class ThemeNames
 
         Dim confidenceIntervalValue As String 'DSAS v3.1
         Dim isLogTabular As Boolean
-        Dim primaryKeyIndex As Integer
+        Dim offshoreIndex As Integer
         Dim castDirIndex As Integer
-        Dim listOfBiasFields As ArrayList
-        Dim listOfBiasFieldIndices As ArrayList
-        Dim listOfBiasFieldNames As ArrayList
+        Dim listOfBiasValues As ArrayList
+        Dim listOfDistances As ArrayList
+        Dim listOfBiasDistances As ArrayList
         Dim listOfTransectFieldNames As ArrayList
 
         Dim iTransectID As Integer
@@ -83,10 +83,6 @@ Partial Public Class ThemeNames
         Dim idx As Integer
         Dim listOfBaselineFeatures As ArrayList
         Dim tArray() As Double 'DSAS v3.1
-
-        Dim ArgumentException As System.ArgumentException
-        Dim COMException As System.Runtime.InteropServices.COMException
-        Dim Exception As System.Exception
 
         ' Holds one transect's values from SetTransectFieldValues until InsertFeature writes them.
         Dim hashTransectAnchor As Hashtable ' DSAS v3.1
@@ -96,9 +92,9 @@ Partial Public Class ThemeNames
 
         listOfFields = New System.Collections.ArrayList
         hashTransectAnchor = New Hashtable 'DSAS v3.1
-        listOfBiasFields = New System.Collections.ArrayList
-        listOfBiasFieldIndices = New System.Collections.ArrayList
-        listOfBiasFieldNames = New System.Collections.ArrayList
+        listOfBiasValues = New System.Collections.ArrayList
+        listOfDistances = New System.Collections.ArrayList
+        listOfBiasDistances = New System.Collections.ArrayList
 
         eDsasUtil = New DSASUtility
         pGeodbases = New Geodbases
@@ -133,7 +129,7 @@ Partial Public Class ThemeNames
                 writeLine("Reading the registry values...")
             End If
             regutil.Read()
-            regutil.TraceRegistrayValues()
+            regutil.TraceRegistryValues()
 
             'Check if base layer is in map
             If m_infoSwitch.TraceInfo And isLogTabular Then
@@ -252,12 +248,11 @@ Partial Public Class ThemeNames
             confidenceIntervalValue = regutil.ConfidenceInterval
 
             ' DSAS v3.1 - Check to see if bias field exists 
-            iFieldCount = m_mapUtil.GetFieldIndex(pShorelineFeatureLayer, "Bias")
-            ' Despite its name, iFieldCount holds the index of the fixed "Bias" field, or -1 when
-            ' it is absent. That index later decides whether the bias tables are built, and it is
+            biasField = m_mapUtil.GetFieldIndex(pShorelineFeatureLayer, "Bias")
+            ' biasField holds the index of the fixed "Bias" field, or -1 when it is absent. That index later decides whether the bias tables are built, and it is
             ' passed into every transect write.
-            If iFieldCount > -1 Then
-                If m_mapUtil.GetFieldType(pShorelineFeatureLayer, iFieldCount) > esriFieldType.esriFieldTypeDouble Then
+            If biasField > -1 Then
+                If m_mapUtil.GetFieldType(pShorelineFeatureLayer, biasField) > esriFieldType.esriFieldTypeDouble Then
                     MsgBox("Bias Field Must be of Type Integer or Double")
                     Exit Sub
                 End If
@@ -287,16 +282,16 @@ Partial Public Class ThemeNames
             ' rejected too.
             If regutil.OnOff Then
                 'Check the Offshore set of fields
-                primaryKeyIndex = m_mapUtil.GetFieldIndex(inputBaselineLayer, "Offshore")
+                offshoreIndex = m_mapUtil.GetFieldIndex(inputBaselineLayer, "Offshore")
                 castDirIndex = m_mapUtil.GetFieldIndex(inputBaselineLayer, "CastDir")
 
-                If primaryKeyIndex = -1 Or castDirIndex = -1 Then 'field not available
+                If offshoreIndex = -1 Or castDirIndex = -1 Then 'field not available
                     Exit Sub
                 End If
 
                 ' The type must be exactly SmallInteger, unlike the Bias and ID checks, which
                 ' accept any numeric type.
-                If m_mapUtil.GetFieldType(inputBaselineLayer, primaryKeyIndex) <> esriFieldType.esriFieldTypeSmallInteger Then
+                If m_mapUtil.GetFieldType(inputBaselineLayer, offshoreIndex) <> esriFieldType.esriFieldTypeSmallInteger Then
                     MsgBox("Offshore Field Must be of Type Integer")
                     Exit Sub
                 End If
@@ -331,7 +326,6 @@ Partial Public Class ThemeNames
             End If
 
             'v3.3.1
-            listOfBaselineFeatures = New ArrayList
             listOfBaselineFeatures = eDsasUtil.SortBaselineFeatures(featCurs)
 
             If listOfBaselineFeatures.Count < 1 Then
@@ -344,8 +338,8 @@ Partial Public Class ThemeNames
                 writeLine("Sorting shorelines by dates...")
             End If
             If pShorelineFeatureLayer Is Nothing Then Exit Sub
-            sortShorelinesByDate = eDsasUtil.SortShorelinesByDate(pShorelineFeatureLayer, shoreLayerDateField)
-            If sortShorelinesByDate Is Nothing Then Exit Sub
+            shorelinesByDate = eDsasUtil.SortShorelinesByDate(pShorelineFeatureLayer, shoreLayerDateField)
+            If shorelinesByDate Is Nothing Then Exit Sub
 
             If m_infoSwitch.TraceInfo And isLogTabular Then
                 writeLine("Opening personal geodatabase...")
@@ -366,14 +360,14 @@ Partial Public Class ThemeNames
 
             ' DSAS v3.1 change
             listOfTransectFieldNames = eDsasUtil.SetTransectFieldNames("")
-            ' listOfTransectFeatures is reused as the field list for each table and is overwritten
+            ' listOfFieldProperties is reused as the field list for each table and is overwritten
             ' before every create call.
-            listOfTransectFeatures = eDsasUtil.AddTransectFields(pGeometryDefinition)
+            listOfFieldProperties = eDsasUtil.AddTransectFields(pGeometryDefinition)
             ' We use two lists here; one is for column names, the other having both names and alias
             intersectFldList = eDsasUtil.SetFieldNames("Intersect", -1)
 
             Dim bRet As Boolean = pGeodbases.CreateWorkspaceFeatureClass(m_transectName, listOfTransectFieldNames, _
-                                                                         listOfTransectFeatures, esriFeatureType.esriFTSimple, esriGeometryType.esriGeometryPolyline, _
+                                                                         listOfFieldProperties, esriFeatureType.esriFTSimple, esriGeometryType.esriGeometryPolyline, _
                                                                          m_mapUtil.CurrentMap, Nothing, "")
 
             'Exit if feature class create failed.
@@ -418,8 +412,8 @@ Partial Public Class ThemeNames
                 writeLine("Creating the intersect table...")
             End If
 
-            listOfTransectFeatures = eDsasUtil.AddFields("Intersect", -1)
-            bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Intersect", intersectFldList, listOfTransectFeatures, Nothing, "")
+            listOfFieldProperties = eDsasUtil.AddFields("Intersect", -1)
+            bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Intersect", intersectFldList, listOfFieldProperties, Nothing, "")
 
             'Exit if feature class create failed.
             If Not bRet Then
@@ -448,8 +442,8 @@ Partial Public Class ThemeNames
                 writeLine("Creating distance table...")
             End If
             distList = eDsasUtil.SetFieldNames("Distance", -1)
-            listOfTransectFeatures = eDsasUtil.AddFields("Distance", -1)
-            bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Distance", distList, listOfTransectFeatures, Nothing, "")
+            listOfFieldProperties = eDsasUtil.AddFields("Distance", -1)
+            bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Distance", distList, listOfFieldProperties, Nothing, "")
 
             'Exit if feature class create failed.
             If Not bRet Then
@@ -468,13 +462,13 @@ Partial Public Class ThemeNames
             '***********************************************************************************************************************
 
             'build Bias Table only if the BIAS field is in the shoreline shapefile
-            If iFieldCount > -1 Then
+            If biasField > -1 Then
                 '***********************************************************************************************************************
                 'create Bias table
                 biasList = eDsasUtil.setBiasFieldNames(biasUncertaintyField, "")
 
-                listOfTransectFeatures = eDsasUtil.AddBiasFields(biasUncertaintyField)
-                bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Bias", biasList, listOfTransectFeatures, Nothing, "")
+                listOfFieldProperties = eDsasUtil.AddBiasFields(biasUncertaintyField)
+                bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_Bias", biasList, listOfFieldProperties, Nothing, "")
                 '
                 biasTable = pGeodbases.BiasTable
 
@@ -489,16 +483,16 @@ Partial Public Class ThemeNames
                 '***********************************************************************************************************************
                 'create BiasDistance table
                 listOfFields = eDsasUtil.SetFieldNames("Bias_Dist", biasUncertaintyField)
-                listOfTransectFeatures = eDsasUtil.AddFields("Bias_Dist", biasUncertaintyField)
-                bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_BiasInters", listOfFields, listOfTransectFeatures, Nothing, "")
-                zTable = pGeodbases.BiasDistTable
+                listOfFieldProperties = eDsasUtil.AddFields("Bias_Dist", biasUncertaintyField)
+                bRet = pGeodbases.CreateWorkspaceTable(m_transectName & "_BiasInters", listOfFields, listOfFieldProperties, Nothing, "")
+                biasDistTable = pGeodbases.BiasDistTable
 
-                If zTable Is Nothing Then
+                If biasDistTable Is Nothing Then
                     MsgBox("Bias Distance Table could not be created!")
                     If m_infoSwitch.TraceInfo Then writeLine("Bias Distance table could not be created, existing program...")
                     Exit Sub
                 End If
-                m_mapUtil.AddTableToToc(zTable)
+                m_mapUtil.AddTableToToc(biasDistTable)
                 '***********************************************************************************************************************
             End If
             'Check to see if Baseline Layer has the appropriate offshore field, if it does then find out if its false and then reverse
@@ -579,10 +573,10 @@ Partial Public Class ThemeNames
 
                         ' Offshore follows the same rule: null or below 1 means not offshore, and
                         ' 1 or more means offshore.
-                        If IsDBNull(pFeat.Value(primaryKeyIndex)) Then
+                        If IsDBNull(pFeat.Value(offshoreIndex)) Then
                             eDsasUtil.isOffshore(False)
                         Else
-                            If CType(pFeat.Value(primaryKeyIndex), Integer) >= 1 Then
+                            If CType(pFeat.Value(offshoreIndex), Integer) >= 1 Then
                                 eDsasUtil.isOffshore(True)
                             Else
                                 eDsasUtil.isOffshore(False)
@@ -607,22 +601,22 @@ Partial Public Class ThemeNames
                     If Not pPolylineSegment Is Nothing Then
                         '***********************************************************
                         'DSAS3.1 changes. 
-                        eDsasUtil.SetTransectFieldValues(sortShorelinesByDate, pPolylineSegment, hashTransectAnchor, 1, tArray, _
+                        eDsasUtil.SetTransectFieldValues(shorelinesByDate, pPolylineSegment, hashTransectAnchor, 1, tArray, _
                                                          iTransectID, shoreLayerDateField, shoreLayerAccuracyField, regutil.DefaultAccuracy, _
-                                                         regutil.FurthestDistance, transectDirection, i, iFieldCount, biasUncertaintyField, _
-                                                         listOfBiasFields, listOfBiasFieldIndices, listOfBiasFieldNames, isLogTabular)
+                                                         regutil.FurthestDistance, transectDirection, i, biasField, biasUncertaintyField, _
+                                                         listOfBiasValues, listOfDistances, listOfBiasDistances, isLogTabular)
 
                         pGeodbases.InsertFeature(Nothing, listOfTransectFieldNames, intersectFldList, _
-                                                 hashTransectAnchor, listOfBiasFields, iFieldCount, _
-                                                 biasUncertaintyField, listOfBiasFieldIndices, listOfBiasFieldNames)
+                                                 hashTransectAnchor, listOfBiasValues, biasField, _
+                                                 biasUncertaintyField, listOfDistances, listOfBiasDistances)
 
                         ' InsertFeature reads the values that SetTransectFieldValues just put into
                         ' these collections. They are emptied here so the next transect does not
                         ' carry over this one's entries.
                         hashTransectAnchor.Clear()
-                        listOfBiasFields.Clear()
-                        listOfBiasFieldIndices.Clear()
-                        listOfBiasFieldNames.Clear()
+                        listOfBiasValues.Clear()
+                        listOfDistances.Clear()
+                        listOfBiasDistances.Clear()
                         '*************************************************************
                         i += 1
                     End If
@@ -646,19 +640,19 @@ Partial Public Class ThemeNames
                         If Not pPolylineSegment Is Nothing Then
                             '****************************************************************
                             ' DSAS v3.1 - Set the DSAS v3.1 fields here too.
-                            eDsasUtil.SetTransectFieldValues(sortShorelinesByDate, pPolylineSegment, hashTransectAnchor, 1, tArray, _
+                            eDsasUtil.SetTransectFieldValues(shorelinesByDate, pPolylineSegment, hashTransectAnchor, 1, tArray, _
                                                              iTransectID, shoreLayerDateField, shoreLayerAccuracyField, regutil.DefaultAccuracy, _
-                                                             regutil.FurthestDistance, transectDirection, i, iFieldCount, biasUncertaintyField, _
-                                                             listOfBiasFields, listOfBiasFieldIndices, listOfBiasFieldNames, isLogTabular)
+                                                             regutil.FurthestDistance, transectDirection, i, biasField, biasUncertaintyField, _
+                                                             listOfBiasValues, listOfDistances, listOfBiasDistances, isLogTabular)
 
                             pGeodbases.InsertFeature(Nothing, listOfTransectFieldNames, intersectFldList, _
-                                                   hashTransectAnchor, listOfBiasFields, iFieldCount, _
-                                                   biasUncertaintyField, listOfBiasFieldIndices, listOfBiasFieldNames)
+                                                   hashTransectAnchor, listOfBiasValues, biasField, _
+                                                   biasUncertaintyField, listOfDistances, listOfBiasDistances)
 
                             hashTransectAnchor.Clear()
-                            listOfBiasFields.Clear()
-                            listOfBiasFieldIndices.Clear()
-                            listOfBiasFieldNames.Clear()
+                            listOfBiasValues.Clear()
+                            listOfDistances.Clear()
+                            listOfBiasDistances.Clear()
                             '******************************************************************
                             i += 1
                             If m_infoSwitch.TraceInfo Then System.Diagnostics.Trace.Write(ControlChars.NewLine)
@@ -698,24 +692,24 @@ Partial Public Class ThemeNames
             If Not (m_mapUtil Is Nothing) Then m_mapUtil = Nothing
             If Not (distTable Is Nothing) Then distTable = Nothing
             If Not (biasTable Is Nothing) Then biasTable = Nothing
-            If Not (zTable Is Nothing) Then zTable = Nothing
+            If Not (biasDistTable Is Nothing) Then biasDistTable = Nothing
 
-            If Not (listOfBiasFields Is Nothing) Then listOfBiasFields = Nothing
-            If Not (listOfBiasFieldIndices Is Nothing) Then listOfBiasFieldIndices = Nothing
-            If Not (listOfBiasFieldNames Is Nothing) Then listOfBiasFieldNames = Nothing
+            If Not (listOfBiasValues Is Nothing) Then listOfBiasValues = Nothing
+            If Not (listOfDistances Is Nothing) Then listOfDistances = Nothing
+            If Not (listOfBiasDistances Is Nothing) Then listOfBiasDistances = Nothing
 
 
             If Not (listOfFields Is Nothing) Then listOfFields = Nothing
 
-        Catch ArgumentException
+        Catch argex As ArgumentException
             pGeodbases.AbortTransaction()
-            handleArgException(ArgumentException)
-        Catch COMException
+            handleArgException(argex)
+        Catch comex As COMException
             pGeodbases.AbortTransaction()
-            handleComException(COMException)
-        Catch Exception
+            handleComException(comex)
+        Catch ex As Exception
             pGeodbases.AbortTransaction()
-            handleException(Exception)
+            handleException(ex)
         End Try
     End Sub
 
