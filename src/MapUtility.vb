@@ -113,12 +113,6 @@ Public Class MapUtility
 
     Dim distanceX As Double
     Dim distanceY As Double
-    Dim Ua As Double
-    Dim aLine As ILine
-
-    aLine = New ESRI.ArcGIS.Geometry.Line
-    aLine.PutCoords(startPoint, endPoint)
-
     distanceX = endPoint.X - startPoint.X
     distanceY = endPoint.Y - startPoint.Y
 
@@ -156,19 +150,19 @@ Public Class MapUtility
   ''' </summary>
   Public Function GetFieldIndex(ByVal featLayer As IFeatureLayer, ByVal inFldName As String) As Integer
     Dim layerFields As ILayerFields
-    Dim var As Integer
+    Dim fieldIndex As Integer
     If featLayer Is Nothing Then
       MsgBox("Feature layer not found!", MsgBoxStyle.Critical + MsgBoxStyle.OKOnly, "Error ...")
       If m_errorSwitch.TraceError Then writeLine("Feature layer not found.")
       Return -1
     Else
       layerFields = CType(featLayer, ILayerFields)
-      var = layerFields.FindField(inFldName)
-      If var = -1 Then var = layerFields.FindField(UCase(inFldName))
-      If var = -1 Then var = layerFields.FindField(LCase(inFldName))
+      fieldIndex = layerFields.FindField(inFldName)
+      If fieldIndex = -1 Then fieldIndex = layerFields.FindField(UCase(inFldName))
+      If fieldIndex = -1 Then fieldIndex = layerFields.FindField(LCase(inFldName))
       ' These field names are optional. A miss on them returns -1 silently, so callers can probe
       ' for them without a message box.
-      If var = -1 And inFldName <> "Bias" _
+      If fieldIndex = -1 And inFldName <> "Bias" _
         And inFldName <> "ID" _
         And inFldName <> "DistBiasP" _
         And inFldName <> "Uncertainty" _
@@ -180,7 +174,7 @@ Public Class MapUtility
         & " could not be found in " _
         & featLayer.Name & ".")
       End If
-      Return var
+      Return fieldIndex
     End If
   End Function
 
@@ -189,13 +183,13 @@ Public Class MapUtility
   ''' </summary>
   Public Function GetTableFieldIndex(ByVal inTable As ITable, ByVal inFldName As String) As Integer
     Dim fields As IFields
-    Dim var As Integer
+    Dim fieldIndex As Integer
     If inTable Is Nothing Then Return -1
     fields = inTable.Fields
-    var = fields.FindField(inFldName)
-    If var = -1 Then var = fields.FindField(UCase(inFldName))
-    If var = -1 Then var = fields.FindField(LCase(inFldName))
-    Return var
+    fieldIndex = fields.FindField(inFldName)
+    If fieldIndex = -1 Then fieldIndex = fields.FindField(UCase(inFldName))
+    If fieldIndex = -1 Then fieldIndex = fields.FindField(LCase(inFldName))
+    Return fieldIndex
   End Function
 
   ''' <summary>
@@ -205,7 +199,7 @@ Public Class MapUtility
   ''' </summary>
   Public Function GetLCIName(ByVal featLayer As IFeatureLayer) As String
     Dim inFldName As String
-    Dim var As Integer
+    Dim fieldIndex As Integer
     Dim lciName As String = ""
     If featLayer Is Nothing Then
       MsgBox("Feature layer not found!", MsgBoxStyle.Critical + MsgBoxStyle.OKOnly, "Error ...")
@@ -214,26 +208,26 @@ Public Class MapUtility
     End If
     Dim layerFields As ILayerFields = CType(featLayer, ILayerFields)
     inFldName = "LCI"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = ""
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = ""
     inFldName = "LCI90"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "90"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "90"
     inFldName = "LCI95"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "95"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "95"
     inFldName = "LCI98"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "98"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "98"
     inFldName = "LCI99"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "99"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "99"
     inFldName = "LCI99_8"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "99.8"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "99.8"
     inFldName = "LCI99_9"
-    var = layerFields.FindField(inFldName)
-    If var > -1 Then lciName = "99.9"
+    fieldIndex = layerFields.FindField(inFldName)
+    If fieldIndex > -1 Then lciName = "99.9"
     Return lciName
   End Function
 
@@ -290,7 +284,6 @@ Public Class MapUtility
 
     Dim simpleLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
     Dim simpleRenderer As ISimpleRenderer = New SimpleRenderer
-    geoFeaturelayer = New FeatureLayer
 
     simpleLineSymbol.Color = colorValue
     simpleLineSymbol.Width = lineWidth
@@ -313,7 +306,6 @@ Public Class MapUtility
 
     Dim simpleLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
     Dim simpleRenderer As ISimpleRenderer = New SimpleRenderer
-    geoFeaturelayer = New FeatureLayer
     colorVal = New RgbColor
     colorVal.RGB = colorValue
 
