@@ -81,14 +81,14 @@ Public Class DefaultMisc
                     .txtTwoLegLength.Text, .cmbCastDirection.Items(.cmbCastDirection.SelectedIndex), iColor, .numUpDownWidth.Text, _
                     transect.cmbBaselineFC.Items(transect.cmbBaselineFC.SelectedIndex), transect.cmbShorelineFC.Items(transect.cmbShorelineFC.SelectedIndex), _
                     transect.cmbDateField.Items(transect.cmbDateField.SelectedIndex), transect.cmbAccuracyField.Items(transect.cmbAccuracyField.SelectedIndex), _
-                    transect.txtDefaultAccuracy.Text, CType(.radOffshore.Checked, Boolean), CType(.radFurthest.Checked, Boolean), transect.cboCI.SelectedItem, .radOnOff.Checked)
+                    transect.txtDefaultAccuracy.Text, .radOffshore.Checked, .radFurthest.Checked, transect.cboCI.SelectedItem, .radOnOff.Checked)
 
                 Else
                     regutil.Write(.txtTransectSpacing.Text, .txtTransectLength.Text, _
                     .txtTwoLegLength.Text, .cmbCastDirection.Items(.cmbCastDirection.SelectedIndex), iColor, .numUpDownWidth.Text, _
                     transect.cmbBaselineFC.Items(transect.cmbBaselineFC.SelectedIndex), transect.cmbShorelineFC.Items(transect.cmbShorelineFC.SelectedIndex), _
                     transect.cmbDateField.Items(transect.cmbDateField.SelectedIndex), transect.cmbAccuracyField.Items(transect.cmbAccuracyField.SelectedIndex), _
-                    transect.txtDefaultAccuracy.Text, CType(.radOffshore.Checked, Boolean), CType(.radFurthest.Checked, Boolean), transect.cboCI.SelectedItem, .radOnOff.Checked)
+                    transect.txtDefaultAccuracy.Text, .radOffshore.Checked, .radFurthest.Checked, transect.cboCI.SelectedItem, .radOnOff.Checked)
                 End If
             End With
         Catch err As Exception

@@ -73,7 +73,7 @@ Public Class DefaultParams
 
 	Public Overrides Sub OnClick()
 		Dim transactsForm As New DefaultTransacts
-		Dim miscregutil As New DefaultMisc
+		Dim miscForm As New DefaultMisc
 		Dim doc As IMxDocument = m_app.Document
 		Dim loopcnt As Integer
 		Dim shortname As String
@@ -83,7 +83,7 @@ Public Class DefaultParams
 		foundSL = False
         Try
             Globals.transectFrm = transactsForm
-            Globals.miscFrm = miscregutil
+            Globals.miscFrm = miscForm
             Globals.fMap = doc.FocusMap
             ' Fewer than two layers ends the click silently: only the info trace records it and no
             ' dialog opens. The globals above are already assigned by then.
@@ -163,13 +163,13 @@ Public Class DefaultParams
             End If
 
             If Globals.regutil.Steps > 0 Then
-                miscregutil.txtTransectSpacing.Text = Globals.regutil.Steps
+                miscForm.txtTransectSpacing.Text = Globals.regutil.Steps
             End If
             If Globals.regutil.TransectLength > 0 Then
-                miscregutil.txtTransectLength.Text = Globals.regutil.TransectLength
+                miscForm.txtTransectLength.Text = Globals.regutil.TransectLength
             End If
             If Globals.regutil.TransectLegLength > 0 Then
-                miscregutil.txtTwoLegLength.Text = Globals.regutil.TransectLegLength
+                miscForm.txtTwoLegLength.Text = Globals.regutil.TransectLegLength
             End If
             
             transectDirection = Globals.regutil.TransectDirection
@@ -177,8 +177,8 @@ Public Class DefaultParams
                 ' This assumes the cast direction list has at least two items. The match is exact
                 ' and case-sensitive, and with no match the current selection is kept.
                 For loopcnt = 0 To 1
-                    If CStr(miscregutil.cmbCastDirection.Items.Item(loopcnt)) = transectDirection Then
-                        miscregutil.cmbCastDirection.SelectedIndex = loopcnt
+                    If CStr(miscForm.cmbCastDirection.Items.Item(loopcnt)) = transectDirection Then
+                        miscForm.cmbCastDirection.SelectedIndex = loopcnt
                     End If
                 Next
             End If

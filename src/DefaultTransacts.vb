@@ -71,7 +71,7 @@ Public Class DefaultTransacts
         Dim pMap As ESRI.ArcGIS.Carto.IMap = fMap
         Dim FOUNDAC As Boolean = False
         Dim FOUNDDT As Boolean = False
-        Dim shpAccuracyName, shpDateName As String
+        Dim shpFieldName As String
         Dim pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim shpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
         Dim pFields As ESRI.ArcGIS.Geodatabase.IFields
@@ -98,25 +98,25 @@ Public Class DefaultTransacts
             ' left out, ignoring case. Both combos receive the same list, and both are sorted, so
             ' index R means the same field in each.
             If Not pFields.Field(I).AliasName.ToUpper Like "SHAPE*" And pFields.Field(I).AliasName.ToUpper <> "OBJECTID" Then
-                shpAccuracyName = pFields.Field(I).AliasName
-                cmbAccuracyField.Items.Add(shpAccuracyName)
-                cmbDateField.Items.Add(shpAccuracyName)
+                shpFieldName = pFields.Field(I).AliasName
+                cmbAccuracyField.Items.Add(shpFieldName)
+                cmbDateField.Items.Add(shpFieldName)
             End If
         Next
 
         For R = 0 To cmbAccuracyField.Items.Count - 1
-            shpAccuracyName = cmbAccuracyField.Items(R)
+            shpFieldName = cmbAccuracyField.Items(R)
 
             ' An empty stored name matches nothing. Matching ignores case, and with no match the
             ' first field is selected.
             If AC <> "" Then
-                If AC.ToUpper = shpAccuracyName.ToUpper Then
+                If AC.ToUpper = shpFieldName.ToUpper Then
                     cmbAccuracyField.SelectedIndex = R
                     FOUNDAC = True
                 End If
             End If
             If DT <> "" Then
-                If DT.ToUpper = shpAccuracyName.ToUpper Then
+                If DT.ToUpper = shpFieldName.ToUpper Then
                     cmbDateField.SelectedIndex = R
                     FOUNDDT = True
                 End If

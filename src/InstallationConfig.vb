@@ -45,10 +45,10 @@ Imports System.ComponentModel
             MyBase.Install(stateSaver)
 
             'Register for COM
-            Dim x As New System.Runtime.InteropServices.RegistrationServices
+            Dim comRegistration As New System.Runtime.InteropServices.RegistrationServices
             ' SetCodeBase records this assembly's file path in the COM registration, so COM
             ' clients can load it from the install folder without the GAC.
-            If Not x.RegisterAssembly(MyBase.GetType().Assembly, System.Runtime.InteropServices.AssemblyRegistrationFlags.SetCodeBase) Then
+            If Not comRegistration.RegisterAssembly(MyBase.GetType().Assembly, System.Runtime.InteropServices.AssemblyRegistrationFlags.SetCodeBase) Then
 
                 Throw New InstallException("Failed To Register for COM")
             End If
@@ -97,8 +97,8 @@ Imports System.ComponentModel
             MyBase.Uninstall(savedState)
 
             'Unregister for COM
-            Dim x As New System.Runtime.InteropServices.RegistrationServices
-            If Not x.UnregisterAssembly(MyBase.GetType().Assembly) Then
+            Dim comRegistration As New System.Runtime.InteropServices.RegistrationServices
+            If Not comRegistration.UnregisterAssembly(MyBase.GetType().Assembly) Then
                 Throw New InstallException("Failed To Unregister for COM")
             End If
             'delete the arcmap.exe.config file
